@@ -1,0 +1,227 @@
+using System;
+using System.ComponentModel;
+using System.Windows.Forms;
+using System.Threading;
+using System.IO;
+using System.Security.Cryptography;
+ 
+namespace evraVel
+{
+	/// <summary>
+	/// Summary description for Form1.
+	/// </summary>
+
+	public partial class Form1 : System.Windows.Forms.Form
+	{
+		public evraVel.RfList	PacketList;
+		private System.Windows.Forms.Button btnClose;
+		private System.Windows.Forms.Button btnReflash;
+		private System.Threading.Thread thrdReader;
+		private bool bContinue;
+		private bool twoWireComm;
+		private uint dwOpenFlags;
+		private ManualResetEvent	ev;
+		private Stream	rfStream;
+		private System.Windows.Forms.OpenFileDialog openFileDialog1;
+		private System.Windows.Forms.Button OpenFileButton;
+		private System.Windows.Forms.Label filenameString;
+		private System.Windows.Forms.ProgressBar progressBar;
+		private System.Windows.Forms.Button readinfo;
+		private System.Windows.Forms.TextBox rfInfo;
+		private System.Windows.Forms.Label filenameConst;
+		private System.Windows.Forms.Label readInfoConst;
+		private System.Windows.Forms.Label progressConst;
+		private System.ComponentModel.Container components = null;
+
+		public Form1()
+		{
+			//
+			// Required for Windows Form Designer support
+			//
+			InitializeComponent();
+		}
+
+		/// <summary>
+		/// Converts two ASCII hex digits at data into one byte value, for example "3F" gives 0x3F.
+		/// Letters at or above 'A' are shifted down by 7 so they follow '9'. The two chars are
+		/// overwritten in place.
+		/// </summary>
+		unsafe private int AsciiToHex(sbyte * data)
+		{
+			if(*data >= 'A')
+				*data = (sbyte)(*data-7);
+
+			*data = (sbyte)(*data - 0x30);
+
+			// The first digit becomes the high nibble.
+			int nPath = *data<<4;
+			if(*(data+1) >= 'A')
+				*(data+1) = (sbyte)(*(data+1) - 0x7);
+
+			*(data+1) = (sbyte)(*(data+1) - 0x30);
+
+			return *(data+1) | nPath;
+		}
+
+		/// <summary>
+		/// Clean up any resources being used.
+		/// </summary>
+		protected override void Dispose( bool disposing )
+		{
+			// The worker thread is stopped before the components are disposed.
+			StopThread();
+
+			if( disposing )
+			{
+				if( components != null )
+					components.Dispose();
+			} 
+
+			base.Dispose( disposing );
+		}
+
+		unsafe private void ButtonCancel_Click(object sender, EventArgs e)
+        {
+			if(Module1.fj != null)
+				Module1.FT_Close(Module1.fj);
+			
+			Application.Exit();
+		}
+
+		unsafe private void ClosePort()
+        {
+			bool bClose = true;
+
+			if(Module1.fj == null)
+				return;
+
+			// In two-wire mode the bit mode is reset before closing so the adapter is not left in
+			// bit-bang mode.
+			if(twoWireComm == bClose)
+			{
+				Module1.FT_SetBitMode(Module1.fj, 240, (byte)FTDI.FT_BIT_MODES.FT_BIT_MODE_RESET);
+			}
+						
+			Module1.FT_Close(Module1.fj);
+
+			Module1.fj = 0;
+		}
+
+		unsafe private void StopThread()
+		{
+			bool bOutput = true;
+
+			// Clearing bContinue and signalling the event lets the reader leave its wait before
+			// the join.
+			bContinue = false;
+			if(Module1.fi != null)
+				Module1.SetEvent(Module1.fi);
+
+			if ((thrdReader != null) && thrdReader.IsAlive)
+			{
+				TimeSpan TheWait = new TimeSpan(0,0,1);
+				
+				// Waits up to one second, then aborts the thread if it is still running.
+				if (thrdReader.Join(TheWait) != bOutput)
+				{
+					// Nope, it's still alive!
+					thrdReader.Abort();
+				}
+			}
+		}
+
+		void StartThread()
+		{
+			thrdReader = new Thread(new ThreadStart(ReflashProc));
+			bContinue = true;
+			thrdReader.Start();
+
+			// Yield the CPU
+			while(!thrdReader.IsAlive){}
+			Thread.Sleep(1000);
+			return;
+		}
+
+		private void OpenFileButton_Click(object sender, System.EventArgs e)
+		{
+			openFileDialog1.ShowDialog();
+		}
+
+		private void filename_Click(object sender, System.EventArgs e)
+		{
+		
+		}
+
+		private void label1_Click(object sender, System.EventArgs e)
+		{
+		
+		}
+
+		/// <summary>
+		/// Decrypts encryptedData in 128-byte RSA blocks into decryptedData and sets *bufferLen to
+		/// the bytes written. On any failure the message goes to rfInfo and *bufferLen stays 0.
+		/// </summary>
+		unsafe private void Decrypt(string privateKeyText, byte[] encryptedData, byte[] decryptedData, int *bufferLen)
+		{
+			try
+			{
+				*bufferLen = 0;
+				int lengthRead = 0;
+				int lengthDataRead = 0;
+				byte[] data;
+				int actualLength;
+				byte[] Message;
+				int length;
+
+				// Define a new RSA key with the private key information.
+				CspParameters cspParams = new CspParameters();
+				cspParams.ProviderType = 1;  //PROV_RSA_FULL
+				RSACryptoServiceProvider rsa = new RSACryptoServiceProvider(cspParams);
+
+				rsa.FromXmlString(privateKeyText);
+
+				do
+				{
+					// A short last block is zero-padded to 128 bytes. For 300 bytes of input the
+					// blocks are 128, 128 and 44.
+					Message = new byte [128];
+					Array.Clear(Message, 0, 128);
+					actualLength = 128;
+					length = encryptedData.Length;
+
+					if(lengthRead + 128 > length)
+						actualLength = length - lengthRead; 
+
+					Array.Copy(encryptedData, lengthRead, Message, 0, actualLength);
+
+					// False selects PKCS#1 v1.5 padding rather than OAEP.
+					data = rsa.Decrypt(Message, false);
+					
+					// decryptedData must hold every plaintext block, or Array.Copy throws and the
+					// catch reports it.
+					Array.Copy(data, 0, decryptedData, lengthDataRead, data.Length);
+					lengthDataRead += data.Length;
+					lengthRead += actualLength;
+
+				}
+				while(lengthRead < encryptedData.Length);
+
+				*bufferLen = lengthDataRead;
+			}
+			catch( Exception ex )
+			{
+				rfInfo.Text = ex.Message;
+			}
+		}
+
+		private void rfInfo_TextChanged(object sender, System.EventArgs e)
+		{
+		
+		}
+
+		private void progressBar_Click(object sender, System.EventArgs e)
+		{
+		
+		}
+	}
+}
