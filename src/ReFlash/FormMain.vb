@@ -120,7 +120,7 @@ Public Class FormMain
 
         Dim cmd, hx As String
 
-        hx = """" & TBfile.Text
+        hx = """" & TBfile.Text & """"
 
         If comPort = "" Or TBfile.Text = "" Then Exit Sub
 

@@ -3,6 +3,7 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using System.Threading;
 using System.IO;
+using System.Text;
 using System.Security.Cryptography;
  
 namespace evraVel
@@ -32,6 +33,7 @@ namespace evraVel
 		private System.Windows.Forms.Label readInfoConst;
 		private System.Windows.Forms.Label progressConst;
 		private System.ComponentModel.Container components = null;
+		private const string NoDevice = "No FTDI device found";
 
 		public Form1()
 		{
@@ -145,6 +147,100 @@ namespace evraVel
 		private void OpenFileButton_Click(object sender, System.EventArgs e)
 		{
 			openFileDialog1.ShowDialog();
+			filenameString.Text = openFileDialog1.FileName;
+		}
+
+		private void btnReflash_Click(object sender, System.EventArgs e)
+		{
+			if(openFileDialog1.FileName == "")
+				return;
+
+			rfStream = openFileDialog1.OpenFile();
+			ev = new ManualResetEvent(false);
+			Module1.fi = ev;
+			StartThread();
+		}
+
+		/// <summary>
+		/// The reflash thread: decrypts the file in rfStream, makes one packet of each Intel HEX
+		/// record and writes the packets in order to the first device, moving progressBar along.
+		/// </summary>
+		unsafe private void ReflashProc()
+		{
+			byte[] encryptedData = new byte[rfStream.Length];
+			rfStream.Read(encryptedData, 0, encryptedData.Length);
+			rfStream.Close();
+			string privateKeyText = File.ReadAllText(Path.Combine(Application.StartupPath, "PrivateKey.xml"));
+			byte[] decryptedData = new byte[(encryptedData.Length / 128 + 1) * 128];
+			int bufferLen = 0;
+
+			// Decrypt reports a failure in rfInfo, so it runs on the UI thread.
+			Invoke((MethodInvoker)delegate
+			{
+				int length;
+				Decrypt(privateKeyText, encryptedData, decryptedData, &length);
+				bufferLen = length;
+			});
+			if(bufferLen == 0)
+				return;
+
+			PacketList = new RfList();
+			foreach(string line in Encoding.ASCII.GetString(decryptedData, 0, bufferLen).Split('\n'))
+			{
+				string record = line.Trim();
+				if(!record.StartsWith(":"))
+					continue;
+
+				byte[] digits = Encoding.ASCII.GetBytes(record.Substring(1));
+				byte[] packet = new byte[digits.Length / 2];
+				fixed(byte * data = digits)
+				{
+					for(int i = 0; i < packet.Length; i++)
+						packet[i] = (byte)AsciiToHex((sbyte *)data + 2 * i);
+				}
+				PacketList.Add(packet);
+			}
+
+			if(Module1.FT_Open(0, ref Module1.fj) != 0)
+			{
+				Invoke((MethodInvoker)delegate { rfInfo.Text = NoDevice; });
+				return;
+			}
+
+			try
+			{
+				for(int sent = 0; sent < PacketList.Count && bContinue; )
+				{
+					uint written = 0;
+					Module1.FT_Write(Module1.fj, PacketList[sent], (uint)PacketList[sent].Length, ref written);
+					sent++;
+					Invoke((MethodInvoker)delegate { progressBar.Value = sent * progressBar.Maximum / PacketList.Count; });
+
+					// StopThread sets the event, so the wait ends at once when the reflash is stopped.
+					ev.WaitOne(10);
+				}
+			}
+			finally
+			{
+				ClosePort();
+			}
+		}
+
+		private void readinfo_Click(object sender, System.EventArgs e)
+		{
+			if(Module1.FT_Open(0, ref Module1.fj) != 0)
+			{
+				rfInfo.Text = NoDevice;
+				return;
+			}
+
+			uint type = 0, id = 0;
+			byte[] serialNumber = new byte[16];
+			byte[] description = new byte[64];
+			Module1.FT_GetDeviceInfo(Module1.fj, ref type, ref id, serialNumber, description, IntPtr.Zero);
+			rfInfo.Text = "Description: " + Encoding.ASCII.GetString(description).Split('\0')[0] + Environment.NewLine
+				+ "Serial number: " + Encoding.ASCII.GetString(serialNumber).Split('\0')[0];
+			ClosePort();
 		}
 
 		private void filename_Click(object sender, System.EventArgs e)
