@@ -45,7 +45,7 @@ Public Class FormMain
         End If
         cd.ddPort.Sorted = True
 
-        If comsel = -1 Then
+        If comsel = -1 Or comsel >= cd.ddPort.Items.Count Then
             cd.ddPort.SelectedIndex = 0
         Else
             ' comsel indexes the sorted list from the last successful open.
@@ -141,7 +141,7 @@ Public Class FormMain
 
 
     Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
-        If comPort <> "" Then
+        If comPort <> "" And serialPort.IsOpen Then
 
             serialPort.DiscardInBuffer() ' flush any input first so we do not confuse
             SURcommand("x")

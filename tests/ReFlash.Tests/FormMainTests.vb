@@ -96,6 +96,12 @@ Public Class FormMainTests
         Assert.Equal(port, Part(form, "TBport").Text)
         Assert.Equal("Port On", Part(form, "TBstatus").Text)
         Assert.Equal(9600, form.Baud)
+
+        ' The port opened last, listed last, is unplugged: Select Port lists one port fewer.
+        Process.Start("ln", "-s " & port & " /dev/ttyUSB99").WaitForExit()
+        SelectPort("/dev/ttyUSB99", "9600")
+        File.Delete("/dev/ttyUSB99")
+        SelectPort(Nothing, "9600")
     End Sub
 
     <Fact>
@@ -145,6 +151,8 @@ Public Class FormMainTests
         Assert.Equal(ChrW(27) & "x" & eol, Received("Button1"))
         ' Afterwards the port is closed; the form keeps it to itself (a WithEvents property).
         Assert.False(form.GetType().GetProperty("serialPort", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form).IsOpen)
+        ' A second click sends nothing more.
+        Assert.Equal("", Received("Button1"))
     End Sub
 
     <Fact>
