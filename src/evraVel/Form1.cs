@@ -84,8 +84,8 @@ namespace evraVel
 
 		unsafe private void ButtonCancel_Click(object sender, EventArgs e)
         {
-			if(Module1.fj != null)
-				Module1.FT_Close(Module1.fj);
+			if(Module1.ftHandle != null)
+				Module1.FT_Close(Module1.ftHandle);
 			
 			Application.Exit();
 		}
@@ -94,19 +94,19 @@ namespace evraVel
         {
 			bool bClose = true;
 
-			if(Module1.fj == null)
+			if(Module1.ftHandle == null)
 				return;
 
 			// In two-wire mode the bit mode is reset before closing so the adapter is not left in
 			// bit-bang mode.
 			if(twoWireComm == bClose)
 			{
-				Module1.FT_SetBitMode(Module1.fj, 240, (byte)FTDI.FT_BIT_MODES.FT_BIT_MODE_RESET);
+				Module1.FT_SetBitMode(Module1.ftHandle, 240, (byte)FTDI.FT_BIT_MODES.FT_BIT_MODE_RESET);
 			}
 						
-			Module1.FT_Close(Module1.fj);
+			Module1.FT_Close(Module1.ftHandle);
 
-			Module1.fj = 0;
+			Module1.ftHandle = 0;
 		}
 
 		unsafe private void StopThread()
@@ -116,8 +116,8 @@ namespace evraVel
 			// Clearing bContinue and signalling the event lets the reader leave its wait before
 			// the join.
 			bContinue = false;
-			if(Module1.fi != null)
-				Module1.SetEvent(Module1.fi);
+			if(Module1.readerEvent != null)
+				Module1.SetEvent(Module1.readerEvent);
 
 			if ((thrdReader != null) && thrdReader.IsAlive)
 			{
@@ -157,7 +157,7 @@ namespace evraVel
 
 			rfStream = openFileDialog1.OpenFile();
 			ev = new ManualResetEvent(false);
-			Module1.fi = ev;
+			Module1.readerEvent = ev;
 			StartThread();
 		}
 
@@ -201,7 +201,7 @@ namespace evraVel
 				PacketList.Add(packet);
 			}
 
-			if(Module1.FT_Open(0, ref Module1.fj) != 0)
+			if(Module1.FT_Open(0, ref Module1.ftHandle) != 0)
 			{
 				Invoke((MethodInvoker)delegate { rfInfo.Text = NoDevice; });
 				return;
@@ -212,7 +212,7 @@ namespace evraVel
 				for(int sent = 0; sent < PacketList.Count && bContinue; )
 				{
 					uint written = 0;
-					Module1.FT_Write(Module1.fj, PacketList[sent], (uint)PacketList[sent].Length, ref written);
+					Module1.FT_Write(Module1.ftHandle, PacketList[sent], (uint)PacketList[sent].Length, ref written);
 					sent++;
 					Invoke((MethodInvoker)delegate { progressBar.Value = sent * progressBar.Maximum / PacketList.Count; });
 
@@ -228,7 +228,7 @@ namespace evraVel
 
 		private void readinfo_Click(object sender, System.EventArgs e)
 		{
-			if(Module1.FT_Open(0, ref Module1.fj) != 0)
+			if(Module1.FT_Open(0, ref Module1.ftHandle) != 0)
 			{
 				rfInfo.Text = NoDevice;
 				return;
@@ -237,7 +237,7 @@ namespace evraVel
 			uint type = 0, id = 0;
 			byte[] serialNumber = new byte[16];
 			byte[] description = new byte[64];
-			Module1.FT_GetDeviceInfo(Module1.fj, ref type, ref id, serialNumber, description, IntPtr.Zero);
+			Module1.FT_GetDeviceInfo(Module1.ftHandle, ref type, ref id, serialNumber, description, IntPtr.Zero);
 			rfInfo.Text = "Description: " + Encoding.ASCII.GetString(description).Split('\0')[0] + Environment.NewLine
 				+ "Serial number: " + Encoding.ASCII.GetString(serialNumber).Split('\0')[0];
 			ClosePort();

@@ -10,10 +10,10 @@ namespace evraVel
 	public class Module1
 	{
 		/// <summary>The open device's handle; 0 when none is open.</summary>
-		public static uint fj;
+		public static uint ftHandle;
 
 		/// <summary>The event that the reflash thread waits on between packets.</summary>
-		public static EventWaitHandle fi;
+		public static EventWaitHandle readerEvent;
 
 		[DllImport("ftd2xx.dll")]
 		public static extern int FT_Open(int deviceNumber, ref uint handle);
