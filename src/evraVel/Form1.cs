@@ -84,7 +84,7 @@ namespace evraVel
 
 		unsafe private void ButtonCancel_Click(object sender, EventArgs e)
         {
-			if(Module1.ftHandle != null)
+			if(Module1.ftHandle != 0)
 				Module1.FT_Close(Module1.ftHandle);
 			
 			Application.Exit();
@@ -94,7 +94,7 @@ namespace evraVel
         {
 			bool bClose = true;
 
-			if(Module1.ftHandle == null)
+			if(Module1.ftHandle == 0)
 				return;
 
 			// In two-wire mode the bit mode is reset before closing so the adapter is not left in
