@@ -73,7 +73,7 @@ namespace CrtImplementationDetails
 				Monitor.Enter(@lock, ref couldLockBeTaken);
 				// The stack yields handlers last-added first, so cleanup runs in reverse order of
 				// registration.
-				foreach(EventHandler callback in (IEnumerable)this)
+				foreach(EventHandler callback in this)
 				{
 					callback(source, arguments);
 				}

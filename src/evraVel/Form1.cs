@@ -82,7 +82,7 @@ namespace evraVel
 			base.Dispose( disposing );
 		}
 
-		unsafe private void ButtonCancel_Click(object sender, EventArgs e)
+		private void ButtonCancel_Click(object sender, EventArgs e)
         {
 			if(Module1.ftHandle != 0)
 				Module1.FT_Close(Module1.ftHandle);
@@ -90,18 +90,16 @@ namespace evraVel
 			Application.Exit();
 		}
 
-		unsafe private void ClosePort()
+		private void ClosePort()
         {
-			bool bClose = true;
-
 			if(Module1.ftHandle == 0)
 				return;
 
 			// In two-wire mode the bit mode is reset before closing so the adapter is not left in
 			// bit-bang mode.
-			if(twoWireComm == bClose)
+			if(twoWireComm)
 			{
-				Module1.FT_SetBitMode(Module1.ftHandle, 240, (byte)FTDI.FT_BIT_MODES.FT_BIT_MODE_RESET);
+				Module1.FT_SetBitMode(Module1.ftHandle, 240, FTDI.FT_BIT_MODES.FT_BIT_MODE_RESET);
 			}
 						
 			Module1.FT_Close(Module1.ftHandle);
@@ -109,10 +107,8 @@ namespace evraVel
 			Module1.ftHandle = 0;
 		}
 
-		unsafe private void StopThread()
+		private void StopThread()
 		{
-			bool bOutput = true;
-
 			// Clearing bContinue and signalling the event lets the reader leave its wait before
 			// the join.
 			bContinue = false;
@@ -121,10 +117,8 @@ namespace evraVel
 
 			if ((thrdReader != null) && thrdReader.IsAlive)
 			{
-				TimeSpan TheWait = new TimeSpan(0,0,1);
-				
 				// Waits up to one second, then aborts the thread if it is still running.
-				if (thrdReader.Join(TheWait) != bOutput)
+				if (!thrdReader.Join(new TimeSpan(0,0,1)))
 				{
 					// Nope, it's still alive!
 					thrdReader.Abort();
@@ -141,7 +135,6 @@ namespace evraVel
 			// Yield the CPU
 			while(!thrdReader.IsAlive){}
 			Thread.Sleep(1000);
-			return;
 		}
 
 		private void OpenFileButton_Click(object sender, System.EventArgs e)
@@ -267,7 +260,6 @@ namespace evraVel
 				byte[] data;
 				int actualLength;
 				byte[] Message;
-				int length;
 
 				// Define a new RSA key with the private key information.
 				CspParameters cspParams = new CspParameters();
@@ -283,10 +275,9 @@ namespace evraVel
 					Message = new byte [128];
 					Array.Clear(Message, 0, 128);
 					actualLength = 128;
-					length = encryptedData.Length;
 
-					if(lengthRead + 128 > length)
-						actualLength = length - lengthRead; 
+					if(lengthRead + 128 > encryptedData.Length)
+						actualLength = encryptedData.Length - lengthRead; 
 
 					Array.Copy(encryptedData, lengthRead, Message, 0, actualLength);
 
