@@ -56,13 +56,13 @@ namespace evraVel
 			*data = (sbyte)(*data - 0x30);
 
 			// The first digit becomes the high nibble.
-			int nPath = *data<<4;
+			int highNibble = *data<<4;
 			if(*(data+1) >= 'A')
 				*(data+1) = (sbyte)(*(data+1) - 0x7);
 
 			*(data+1) = (sbyte)(*(data+1) - 0x30);
 
-			return *(data+1) | nPath;
+			return *(data+1) | highNibble;
 		}
 
 		/// <summary>
