@@ -130,9 +130,8 @@ Public Class FormMain
         cmd = Application.StartupPath & cmd
 
         Try
-            ' Style 2 starts the bootloader minimized with focus, and Shell returns without
-            ' waiting for it.
-            Shell(cmd, 2)
+            ' The bootloader starts minimized with focus, and Shell returns without waiting for it.
+            Shell(cmd, AppWinStyle.MinimizedFocus)
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
@@ -180,7 +179,7 @@ Public Class FormMain
 
         If CB1.Checked Then
             ' Only a carriage return is sent, with no line feed.
-            serialPort.Write(Chr(13))  'add EOL
+            serialPort.Write(vbCr)  'add EOL
         End If
 
     End Sub
